@@ -28,7 +28,6 @@ Public Class TxtConta
         If Mask = "" Then
             Mask = "##&##&##&##&###"
             SetMask()
-            Text = tmpMask
         End If
         'el Diseñador de Windows Forms requiere esta llamada.
         InitializeComponent()
@@ -300,9 +299,11 @@ Public Class TxtConta
         On Error Resume Next
         If txt = "" Then
             For a = 0 To tmpMask.Length - 1
-                ' An empty txt sets both digit and separator slots to "x".
-                If tmpMask.Substring(a, 1) = "#" Or tmpMask.Substring(a, 1) = "&" Then
+                ' An empty txt puts "x" back in digit slots and "." in separator slots.
+                If tmpMask.Substring(a, 1) = "#" Then
                     aMask.SetValue("x"c, a)
+                ElseIf tmpMask.Substring(a, 1) = "&" Then
+                    aMask.SetValue("."c, a)
                 Else
                     aMask.SetValue(CChar(tmpMask.Substring(a, 1)), a)
                 End If
