@@ -131,16 +131,13 @@ Public Class TxtConta
                     SelectionStart = inicio
                 End If
             Case Keys.Delete
-                ' Setting Text to empty runs OnTextChanged, which sets Reset and so SetMask
-                ' rebuilds aMask with placeholders for every slot, not only those from the
-                ' caret onward.
-                Text = ""
+                ' Only the slots from the caret onward get their placeholders back.
                 For a = inicio To aMask.Length - 1
                     Select Case aMskMask.GetValue(a)
                         Case "&"
-                            aMask.SetValue(".", a)
+                            aMask.SetValue("."c, a)
                         Case Else
-                            aMask.SetValue("x", a)
+                            aMask.SetValue("x"c, a)
                     End Select
                 Next
                 e.Handled = True

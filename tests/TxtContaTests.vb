@@ -57,14 +57,19 @@ Public Class TxtContaTests
     End Sub
 
     <Fact>
-    Public Sub SuprimirBorraTodasLasCasillas()
+    Public Sub SuprimirBorraDesdeElCursor()
         Dim t As New TxtContaConTeclas()
         t.SelectionStart = 0
         t.Teclea("12345")
         t.SelectionStart = 4
         Assert.True(t.Pulsa(Keys.Delete).Handled)
-        Assert.Equal("xx.xx.xx.xx.xxx", t.Text)
+        Assert.Equal("12.3x.xx.xx.xxx", t.Text)
         Assert.Equal(5, t.SelectionStart)
+        Assert.Equal("1203", t.Cuenta)
+        Assert.Equal(2L, t.NivelCuenta)
+        t.SelectionStart = 0
+        t.Pulsa(Keys.Delete)
+        Assert.Equal("xx.xx.xx.xx.xxx", t.Text)
         Assert.Null(t.Cuenta)
         Assert.Equal(0L, t.NivelCuenta)
     End Sub
