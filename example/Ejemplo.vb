@@ -1,8 +1,8 @@
 Imports System.Windows.Forms
 
 ''' <summary>
-''' A form that holds a TxtConta and a Label showing its Cuenta and NivelCuenta. The control
-''' raises no TextChanged, so the label is updated on its KeyUp.
+''' A form that holds a TxtConta and a Label showing its Cuenta and NivelCuenta, updated on
+''' the control's TextChanged.
 ''' </summary>
 Module Ejemplo
 
@@ -10,7 +10,7 @@ Module Ejemplo
         Dim campo As New Global.TxtConta.TxtConta()
         Dim etiqueta As New Label() With {.Top = 30, .Width = 260}
         Dim muestra = Sub() etiqueta.Text = "Cuenta: " & campo.Cuenta & "   Nivel: " & campo.NivelCuenta
-        AddHandler campo.KeyUp, Sub(sender, e) muestra()
+        AddHandler campo.TextChanged, Sub(sender, e) muestra()
         muestra()
         Dim ventana As New Form() With {.Text = "TxtConta", .Width = 300, .Height = 120}
         ventana.Controls.Add(campo)

@@ -412,13 +412,13 @@ Public Class TxtConta
     End Function
 
     ''' <summary>
-    ''' MyBase.OnTextChanged is not called, so TextChanged handlers attached to this control are
-    ''' not raised. A blank or whitespace Text re-applies the mask.
+    ''' A blank or whitespace Text re-applies the mask, and TextChanged is raised.
     ''' </summary>
     Protected Overloads Overrides Sub OnTextChanged(ByVal e As System.EventArgs)
         If Text.Trim = "" Then
             Reset = True
         End If
+        MyBase.OnTextChanged(e)
     End Sub
 
 End Class

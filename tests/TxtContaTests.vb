@@ -106,8 +106,11 @@ Public Class TxtContaTests
     <Fact>
     Public Sub SetTextCargaUnaCuenta()
         Dim t As New TxtContaConTeclas()
+        Dim visto As String = Nothing
+        AddHandler t.TextChanged, Sub(sender, e) visto = t.Text
         t.SetText("1234")
         Assert.Equal("12.34.xx.xx.xxx", t.Text)
+        Assert.Equal("12.34.xx.xx.xxx", visto)
         Assert.Equal("1234", t.Cuenta)
         Assert.Equal(2L, t.NivelCuenta)
         t.SetText("")
