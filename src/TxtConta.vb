@@ -158,7 +158,7 @@ Public Class TxtConta
         Dim aux As String, vx As String
         ' Backspace restores the slot before the caret to its placeholder and is marked
         ' handled, so the text length never changes. The caret ends one slot back.
-        If Asc(e.KeyChar) = 8 Then
+        If e.KeyChar = ControlChars.Back Then
             If inicio <> 0 Then
                 Select Case CStr(aMskMask.GetValue(inicio - 1))
                     Case "&"
