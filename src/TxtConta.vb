@@ -37,8 +37,7 @@ Public Class TxtConta
     <Browsable(True), Localizable(True), DefaultValue(0), Description("Resetea la mascara del objeto, como por ejemplo para borrarlo"), Category("Appearance")> _
    Public Property Reset() As Boolean
         Get
-            Dim b As Boolean
-            Return b
+            Return False
         End Get
         Set(ByVal value As Boolean)
             If value Then SetMask()
@@ -147,7 +146,7 @@ Public Class TxtConta
                     salida += aMask.GetValue(a)
                 Next
                 Text = salida
-                SelectionStart = (inicio) + 1
+                SelectionStart = inicio + 1
         End Select
     End Sub
 
@@ -160,7 +159,7 @@ Public Class TxtConta
         ' handled, so the text length never changes. The caret ends one slot back.
         If e.KeyChar = ControlChars.Back Then
             If inicio <> 0 Then
-                Select Case CStr(aMskMask.GetValue(inicio - 1))
+                Select Case aMskMask.GetValue(inicio - 1)
                     Case "&"
                         inicio -= 1
                         aMask.SetValue("."c, inicio)
@@ -181,7 +180,7 @@ Public Class TxtConta
                 aux += aMask.GetValue(a)
             Next
             Text = aux
-            SelectionStart = (inicio) + 1
+            SelectionStart = inicio + 1
         Else
             If Not Char.IsControl(e.KeyChar) Then
                 ' Typing overwrites a slot and never inserts. A separator under the caret is
@@ -224,7 +223,7 @@ Public Class TxtConta
                 Next
 
                 Text = aux
-                SelectionStart = (inicio) + 1
+                SelectionStart = inicio + 1
             End If
         End If
         Dim inicio2, inicio3, nivel As Long, acumulado As String, resultadox As String, resultadoy As String
