@@ -18,7 +18,7 @@ Public Class TxtConta
     ''' <summary>
     ''' a is a shared loop counter used by every method.
     ''' </summary>
-    Dim a As Long, ValorNivel As Long = 0, NumNivel As Long = 0
+    Dim a As Long, ValorCuenta As Long = 0, NumNivel As Long = 0
 
     Private WithEvents miForm As TxtConta
 
@@ -278,7 +278,7 @@ Public Class TxtConta
             Loop
         End If
         ' This goes through the Cuenta setter, which only stores CLng of the value in
-        ' ValorNivel. An empty value raises an error that On Error Resume Next discards.
+        ' ValorCuenta. An empty value raises an error that On Error Resume Next discards.
         Cuenta = acumulado
         NivelCuenta = nivel
     End Sub
@@ -393,7 +393,7 @@ Public Class TxtConta
             Return Cuenta
         End Get
         Set(ByVal Value As String)
-            ValorNivel = CLng(Value)
+            ValorCuenta = CLng(Value)
         End Set
     End Property
     ''' <summary>
